@@ -1,7 +1,3 @@
-Imports Cylaza.Sysatro.CAS.Domain
-Imports Npgsql
-Imports Xunit
-
 Public Class DomainTests
     <Fact>
     Public Sub AddToLogFileCreatesTheFolderOfAnExplicitPath()

@@ -1,6 +1,3 @@
-Imports Cylaza.Sysatro.CAS.Domain
-Imports Xunit
-
 ' Tests of the site as ./start starts it at http://127.0.0.1:8080/.
 Public Class SiteTests
     Private Shared ReadOnly SiteLog As String = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "src", "Errorlog", "Errorlog.txt")
@@ -15,6 +12,14 @@ Public Class SiteTests
         End Try
     End Function
 
+    ' The unescaped Location of the 302 that the site answers.
+    Private Shared Function RedirectOf(ByVal path As String) As String
+        Using response = GetResponse(path)
+            Assert.Equal(302, CInt(response.StatusCode))
+            Return Uri.UnescapeDataString(response.Headers("Location"))
+        End Using
+    End Function
+
     Private Shared Function ReadBody(ByVal path As String) As String
         Using response = GetResponse(path), reader As New IO.StreamReader(response.GetResponseStream())
             Return reader.ReadToEnd()
@@ -23,7 +28,7 @@ Public Class SiteTests
 
     <Fact>
     Public Sub StartUpLogsServerUIDAndMissingLicence()
-        GetResponse("/").Close()
+        RedirectOf("/")
         Dim log As String = IO.File.ReadAllText(SiteLog)
         Assert.Matches("ServerUID :\{[0-9A-F]{8}(-[0-9A-F]{4}){3}-[0-9A-F]{12}\}", log)
         Assert.Contains("Unable to find License File. [{", log)
@@ -31,10 +36,7 @@ Public Class SiteTests
 
     <Fact>
     Public Sub MissingPageRedirectsToErrorpageWithItsMessage()
-        Dim response = GetResponse("/nothere.aspx")
-        response.Close()
-        Dim location As String = Uri.UnescapeDataString(response.Headers("Location"))
-        Assert.Equal(302, CInt(response.StatusCode))
+        Dim location As String = RedirectOf("/nothere.aspx")
         Assert.Equal("/Errorpage.aspx?Message=The page you requested is invalid.", location)
         Assert.Contains("<body>The page you requested is invalid.</body>", ReadBody(location.Replace(" ", "%20")))
         Assert.Contains("Application_Error :System.Web.HttpException (0x80004005): The file '/nothere.aspx' does not exist.", IO.File.ReadAllText(SiteLog))
@@ -42,9 +44,6 @@ Public Class SiteTests
 
     <Fact>
     Public Sub RefusedRequestGetsTheGenericMessage()
-        Dim response = GetResponse("/Web.config")
-        response.Close()
-        Dim location As String = Uri.UnescapeDataString(response.Headers("Location"))
-        Assert.StartsWith("/Errorpage.aspx?Message=An error has occurred and we are sorry", location)
+        Assert.StartsWith("/Errorpage.aspx?Message=An error has occurred and we are sorry", RedirectOf("/Web.config"))
     End Sub
 End Class
