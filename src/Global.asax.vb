@@ -123,12 +123,16 @@ Public Class global_asax
 
     Sub Session_Start(ByVal sender As Object, ByVal e As EventArgs)
         ' Fires when the session is started
+        Application.Lock()
         Application("UserCount") = Val(Application("UserCount")) + 1
+        Application.UnLock()
     End Sub
 
     Sub Session_End(ByVal sender As Object, ByVal e As EventArgs)
         ' Fires when the session ends
+        Application.Lock()
         Application("UserCount") = Val(Application("UserCount")) - 1
+        Application.UnLock()
         Dim oPatientBll As New PatientBLL
         oPatientBll.RemoveFlagPatientInfoAccess(Session("UserCode"), Session("HoCode"), "")
     End Sub
