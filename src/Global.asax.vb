@@ -86,7 +86,7 @@ Public Class global_asax
         Dim oGen As New GenFunction
         ' The shutdown reason is written to Errorlog\Errorlog.txt under the application path. The
         ' other log calls pass an empty path.
-        oGen.AddToLogFile("Application_End" & String.Format("" & vbCrLf & vbCrLf & "_shutDownMessage={0}" & vbCrLf & vbCrLf & "_shutDownStack={1}", shutDownMessage, shutDownStack), Nothing, System.Web.HttpRuntime.AppDomainAppPath() + "\Errorlog\Errorlog.txt", "")
+        oGen.AddToLogFile("Application_End" & String.Format(vbCrLf & vbCrLf & "_shutDownMessage={0}" & vbCrLf & vbCrLf & "_shutDownStack={1}", shutDownMessage, shutDownStack), Nothing, System.Web.HttpRuntime.AppDomainAppPath() + "\Errorlog\Errorlog.txt", "")
 
     End Sub
 
